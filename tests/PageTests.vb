@@ -47,4 +47,18 @@ Public Class PageTests
         Assert.Contains("HttpRequestValidationException", response.Content.ReadAsStringAsync().Result)
     End Sub
 
+    <Fact>
+    Public Sub FilesThatThePageLinks_AreServed()
+        Dim html As String = client.GetStringAsync(sites.DefaultLogo.Address).Result
+        Dim links As MatchCollection = Regex.Matches(html, "(?:href|src)=""([^""]+)""")
+
+        ' The favicon, the stylesheet, jQuery, the default logo and the manual's start page.
+        Assert.Equal(5, links.Count)
+        For Each link As Match In links
+            Dim response As HttpResponseMessage = client.GetAsync(New Uri(sites.DefaultLogo.Address, link.Groups(1).Value)).Result
+            Assert.True(response.StatusCode = HttpStatusCode.OK, link.Groups(1).Value & " answered " & response.StatusCode.ToString())
+            Assert.NotEmpty(response.Content.ReadAsByteArrayAsync().Result)
+        Next
+    End Sub
+
 End Class
