@@ -10,8 +10,9 @@ Public Class Site
 
     Public Sub New(ByVal pageTitle As String, ByVal customLogoFileName As String)
         Dim repo As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../.."))
-        For Each file As String In Directory.GetFiles(Path.Combine(repo, "src"), "*", SearchOption.AllDirectories)
-            Dim copy As String = Path.Combine(root, Path.GetRelativePath(Path.Combine(repo, "src"), file))
+        Dim src As String = Path.Combine(repo, "src")
+        For Each file As String In Directory.GetFiles(src, "*", SearchOption.AllDirectories)
+            Dim copy As String = Path.Combine(root, Path.GetRelativePath(src, file))
             Directory.CreateDirectory(Path.GetDirectoryName(copy))
             IO.File.Copy(file, copy)
         Next
