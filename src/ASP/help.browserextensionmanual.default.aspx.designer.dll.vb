@@ -194,9 +194,9 @@ Namespace ASP
             head.ID = "Head1"
             Dim favicon As HtmlLink = Me.__BuildControl__control3()
             Dim stylesheet As HtmlLink
-            Dim scriptLiteral As LiteralControl
+            Dim jQueryLiteral As LiteralControl
             Dim title As HtmlTitle
-            Dim styleLiteral As LiteralControl
+            Dim styleAndScriptLiteral As LiteralControl
             Dim parser As IParserAccessor = head
             ' The order here becomes the order inside head: favicon, stylesheet, jQuery, title,
             ' then the inline style and script. The inline script relies on jQuery coming before
@@ -204,12 +204,12 @@ Namespace ASP
             parser.AddParsedSubObject(favicon)
             stylesheet = Me.__BuildControl__control4()
             parser.AddParsedSubObject(stylesheet)
-            scriptLiteral = Me.__BuildControl__control5()
-            parser.AddParsedSubObject(scriptLiteral)
+            jQueryLiteral = Me.__BuildControl__control5()
+            parser.AddParsedSubObject(jQueryLiteral)
             title = Me.__BuildControl__control6()
             parser.AddParsedSubObject(title)
-            styleLiteral = Me.__BuildControl__control8()
-            parser.AddParsedSubObject(styleLiteral)
+            styleAndScriptLiteral = Me.__BuildControl__control8()
+            parser.AddParsedSubObject(styleAndScriptLiteral)
             Me.__PageInspector_SetTraceData(New Object() {head, Nothing, 179, 1639, False})
             Return head
         End Function
