@@ -27,7 +27,6 @@ Namespace ASP
             ' The shared flag limits the dependency lookup to the first instance. Later pages
             ' reuse __fileDependencies.
             If Not __initialized Then
-                ' Dim dependencies(1) gives two slots, index 0 and index 1.
                 Dim dependencies(1) As String
                 dependencies(0) = "~/help/browserextensionmanual/Default.aspx"
                 dependencies(1) = "~/help/browserextensionmanual/Default.aspx.vb"
